@@ -95,7 +95,7 @@ Public Class [Global]
 		End If
 	End Sub
 
-	Private Sub Global_AcquireRequestState(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PostAcquireRequestState
+	Private Sub Global_PostAcquireRequestState(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PostAcquireRequestState
 		' *** Intialize all global request state
 		Try
 			Dim dbConnectionIndex As Integer = 0 ' if a specific connection should be used, the index could be stored in Config.ini

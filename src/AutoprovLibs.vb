@@ -5,8 +5,7 @@ Namespace AutoprovLibs.v2
 	Public Class Config
 		' The Config built from the settings file; reload = True reads the file again first.
 		Public Shared Function GetConfig(ByVal reload As Boolean, ByVal dbConnectionIndex As Integer) As Structures.Config
-			HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_NinjaToolsHelper", reload)
-			Dim ini As Ini = CType(HttpContext.Current.Application("Application_NinjaToolsHelper"), Ini)
+			Dim ini As Ini = HelpersAutoprov.Application.Settings(reload)
 			Dim cfg As New Structures.Config()
 			For Each type As Structures.Config.Enums.InteractionType In [Enum].GetValues(GetType(Structures.Config.Enums.InteractionType))
 				cfg.Interactions(type) = ini("Interactions")(type.ToString()) = "1"

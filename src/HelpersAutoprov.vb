@@ -38,8 +38,9 @@ Namespace HelpersAutoprov
 			End If
 		End Sub
 
-		Private Shared Function Settings() As Ini
-			SetApplicationGlobalVariable("Application_NinjaToolsHelper", False)
+		' The settings file as read, kept in application state; reload = True reads the file again first.
+		Friend Shared Function Settings(Optional ByVal reload As Boolean = False) As Ini
+			SetApplicationGlobalVariable("Application_NinjaToolsHelper", reload)
 			Return HttpContext.Current.Application("Application_NinjaToolsHelper")
 		End Function
 
